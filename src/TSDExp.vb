@@ -84,8 +84,8 @@ Public Class TSDExp
 
         ' Any runtime error jumps to LoadErr, and its description is shown along with mErrText.
         On Error GoTo LoadErr
-        ' mErrText holds a generic failure text until the XML has been saved. Any earlier jump to
-        ' LoadErr is therefore reported as a failure.
+        ' mErrText holds a generic failure text until the XML or the person list has been saved. Any
+        ' earlier jump to LoadErr is therefore reported as a failure.
         mErrText = UIStrings.SStr(UIStrings.safStrings.str_ExpDataError)
 
         mSAFConnect = SAFObject.SAFConnect
@@ -1337,6 +1337,7 @@ Kust:
             domSave = New IO.StreamWriter(sFileName)
             domSave.WriteLine(tblNames)
             domSave.Close()
+            mErrText = ""
 
         End If
 
