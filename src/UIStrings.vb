@@ -24,7 +24,7 @@ Public Class UIStrings
                 SStr = "The file does not match the TSD schema"
             Case safStrings.msg_OverwriteFile
                 SStr = "The person list file already exists. Overwrite it?"
-            Case Else
+            Case safStrings.msg_ExSuccess
                 SStr = "The data was exported successfully."
         End Select
         SStr = Replace(Replace(SStr, "%1", Text1), "%2", Text2)

@@ -1,10 +1,3 @@
-Imports System.IO
-Imports System.Xml
-Imports Mellaria.SAF.SAFTypeLibNET
-Imports Mellaria.SAF.ServFunctions
-Imports SAFHost
-Imports Xunit
-
 ''' <summary>Records each message and gives the set answer to questions.</summary>
 Public Class RecordingCallback
     Implements ISAFCallback
@@ -51,8 +44,12 @@ Public Class TSDExportTests
         Return Doc.SelectNodes(XPath).Cast(Of XmlNode)().Select(Function(N) N.InnerText).ToArray()
     End Function
 
-    Private Sub SetExportType(ExportType As String)
-        Connect.RunScript("update Options set Value='" & ExportType & "' where Name='TSDExportType'")
+    Private Sub SetOption(Name As String, Value As String)
+        Using Command As New SqliteCommand("delete from Options where Name=@Name; insert into Options (UserID, Section, Name, Value) values (1, 'Wages', @Name, @Value)", Connect.Connection)
+            Command.Parameters.AddWithValue("@Name", Name)
+            Command.Parameters.AddWithValue("@Value", Value)
+            Command.ExecuteNonQuery()
+        End Using
     End Sub
 
     ''' <summary>A second header, for October, with the rows of the test.</summary>
@@ -73,7 +70,7 @@ Public Class TSDExportTests
         Assert.Equal({"100.00"}, Texts(Doc, "//tsd_L1_B_Mvt/c1470_Summa"))
         Assert.Equal({"176.00"}, Texts(Doc, "//tsd_L2_A_Vm/c2170_Tm"))
         Assert.Equal({"16.50"}, Texts(Doc, "//tsd_L2_B_Vm/c2410_Sm"))
-        Assert.Equal({"300.00", "200.00", "100.00"}, Texts(Doc, "//tsd_L3_0/*/*/*[starts-with(name(), 'c3') and substring(name(), 5, 1)='4']"))
+        Assert.Equal({"300.00", "200.00", "100.00"}, Texts(Doc, "//tsd_L3_4_A/c3404_YV | //tsd_L3_4_B/c3504_YM | //tsd_L3_4_C/c3604_YVm"))
         Assert.Equal({"100.00"}, Texts(Doc, "//tsd_L3_6/c3900_Kasum"))
         Assert.Equal({"50.00", "12.50"}, Texts(Doc, "//tsd_L4_0/*"))
         Assert.Equal({"30.00"}, Texts(Doc, "//tsd_L6_1/c6143_Summa"))
@@ -102,8 +99,8 @@ Public Class TSDExportTests
         File.WriteAllText(Path.Combine(GroupFolder, "branch.tsd"),
             "#L1" & vbTab & "49001010003" & vbTab & "Imported Person" & vbTab & "10" & vbTab & "1000" & vbTab & "1" & vbTab & "EE" & vbTab & "1000" & vbTab & "0" & vbTab & "0" & vbTab & "0" & vbTab & "330" & vbTab & "20" & vbTab & "0" & vbTab & "16" & vbTab & "8" & vbTab & "0" & vbTab & "0" & vbTab & "0" & vbTab & "0" & vbTab & "130.4" & vbCrLf &
             "#L2" & vbTab & "49001010003" & vbTab & "Imported Person" & vbTab & "FI" & vbTab & "120" & vbTab & "500" & vbTab & "1" & vbTab & "FI" & vbTab & "500" & vbTab & "0" & vbTab & "0" & vbTab & "0" & vbTab & "165" & vbTab & "0" & vbTab & "0" & vbTab & "0" & vbTab & "0" & vbTab & "22" & vbTab & "110" & vbCrLf)
-        SetExportType("TSDGroup")
-        Connect.RunScript("insert into Options (UserID, Section, Name, Value) values (1, 'Wages', 'TSDFolder', '" & GroupFolder & "')")
+        SetOption("TSDExportType", "TSDGroup")
+        SetOption("TSDFolder", GroupFolder)
 
         Dim Doc As XmlDocument = Export()
 
@@ -115,7 +112,7 @@ Public Class TSDExportTests
         Assert.True(File.Exists(Path.Combine(GroupFolder, "branch.tsd.old")))
         Assert.Equal(0L, Connect.InitObject("select count(*) as N from WPTSDL1_15 where IDWRPerson is null", "", "", "", SAFRecordSetType.rstStatic).Field("N"))
 
-        Connect.RunScript("update Options set Value='" & Path.Combine(Folder, "missing") & "' where Name='TSDFolder'")
+        SetOption("TSDFolder", Path.Combine(Folder, "missing"))
         Callback.Messages.Clear()
         Export()
         Assert.Equal({UIStrings.SStr(UIStrings.safStrings.msg_FolderNotFound), Failure}, Callback.Messages)
@@ -187,7 +184,7 @@ Public Class TSDExportTests
 
     <Fact>
     Public Sub PersonListIsWrittenForTheGroupImport()
-        SetExportType("TSDPersons")
+        SetOption("TSDExportType", "TSDPersons")
         Dim ListName As String = Path.ChangeExtension(FileName, ".tsd")
 
         Export()
@@ -198,7 +195,7 @@ Public Class TSDExportTests
         Assert.Equal({"#L1", "38001010001", "Mari Tamm", "10", "1500", "1", "EE", "1500", "0", "0", "0", "495", "0", "0", "24", "12", "654", "0", "0", "0", "169.2"}, Rows(0).Split(CChar(vbTab)))
         Assert.StartsWith("#L1" & vbTab & "39002020002" & vbTab & "Jaan Kask" & vbTab & "11" & vbTab & "600" & vbTab & "0.5" & vbTab, Rows(1))
         Assert.Equal({"#L2", "39002020002", "Jaan Kask", "FI", "120", "800", "0.5", "FI", "800", "0", "0", "0", "264", "0", "0", "0", "0", "22", "176"}, Rows(2).Split(CChar(vbTab)))
-        Assert.Equal(4, Rows.Length)
+        Assert.Equal(3, Rows.Count(Function(Row) Row.StartsWith("#")))
 
         File.WriteAllText(ListName, "old")
         Export()

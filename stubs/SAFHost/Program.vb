@@ -1,8 +1,6 @@
 ' Stand-in for the host program: it runs SQL scripts into its SQLite database, creates the TSD
 ' export plug-in and hands it the record set of the chosen declaration headers.
 ' Usage: SAFHost <output file> <header ID>[,<header ID>...] <script.sql>...
-Imports Mellaria.SAF.SAFTypeLibNET
-Imports Mellaria.SAF.SAFTSDExpNET
 
 Public Module Program
     Public Sub Main(ByVal Args() As String)

@@ -1,8 +1,5 @@
 ' Stand-in for the host program's connection and application objects over its SQL Server
 ' database: an in-memory SQLite database that runs the SQL the plug-in hands it.
-Imports System.Text.RegularExpressions
-Imports Microsoft.Data.Sqlite
-Imports Mellaria.SAF.SAFTypeLibNET
 
 Public Class SAFConnect
     Implements ISAFConnect, ISAFApplication

@@ -1,7 +1,5 @@
 ' Stand-in for the host program's record set: the rows of one query, read into memory from
 ' SQLite, with their columns as fields.
-Imports Microsoft.Data.Sqlite
-Imports Mellaria.SAF.SAFTypeLibNET
 
 Public Class SAFRecordSet
     Implements ISAFObject, ISAFFields
