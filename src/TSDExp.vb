@@ -192,9 +192,9 @@ Public Class TSDExp
                         Next
 
                         FlRs.Close()
-                        ' File.Copy does not overwrite. If a ".old" copy already exists, an error
-                        ' is raised and the export ends. The original .tsd file stays in place.
-                        System.IO.File.Copy(sFileName, sFileName & ".old")
+                        ' The ".old" copy of an earlier run is overwritten. The original .tsd file
+                        ' stays in place, so a later run imports it again.
+                        System.IO.File.Copy(sFileName, sFileName & ".old", True)
                     End If
                 Next
             End If
@@ -455,12 +455,12 @@ SkipColumn:
 
                     ' The mvtList is added only when at least one of the four breakdown amounts is
                     ' non-zero.
-                    If CInt(.Field("C1160_610")) <> 0 OrElse CInt(.Field("C1160_620")) <> 0 OrElse CInt(.Field("C1160_630")) <> 0 OrElse CInt(.Field("C1160_640")) <> 0 Then
+                    If CDbl(.Field("C1160_610")) <> 0 OrElse CDbl(.Field("C1160_620")) <> 0 OrElse CDbl(.Field("C1160_630")) <> 0 OrElse CDbl(.Field("C1160_640")) <> 0 Then
                         StartDOMElement(mvtLines, rowNodes, "mvtList", 6)
 
                         For i = 1 To 4
                             ' Example: i = 2 reads C1160_620 and writes income code "620".
-                            If CInt(.Field("C1160_6" & i & "0")) <> 0 Then
+                            If CDbl(.Field("C1160_6" & i & "0")) <> 0 Then
                                 StartDOMElement(rowLine, mvtLines, "tsd_L1_A_Mvt", 7)
                                 AddDOMElement(rowLine, "c1150_TuliKood", "6" & i & "0", 8)
                                 AddDOMElement(rowLine, "c1160_Summa", .Field("C1160_6" & i & "0"), 8, True)
@@ -548,11 +548,11 @@ SkipColumn:
                         End If
                     Next
 
-                    If CInt(.Field("c1470_610")) <> 0 Or CInt(.Field("c1470_620")) <> 0 Or CInt(.Field("c1470_630")) <> 0 Or CInt(.Field("c1470_640")) <> 0 Then
+                    If CDbl(.Field("c1470_610")) <> 0 Or CDbl(.Field("c1470_620")) <> 0 Or CDbl(.Field("c1470_630")) <> 0 Or CDbl(.Field("c1470_640")) <> 0 Then
                         StartDOMElement(mvtLines, rowNodes, "mvtList", 6)
 
                         For i = 1 To 4
-                            If CInt(.Field("c1470_6" & i & "0")) <> 0 Then
+                            If CDbl(.Field("c1470_6" & i & "0")) <> 0 Then
                                 StartDOMElement(rowLine, mvtLines, "tsd_L1_B_Mvt", 7)
                                 AddDOMElement(rowLine, "c1460_TuliKood", "6" & i & "0", 8)
                                 AddDOMElement(rowLine, "c1470_Summa", .Field("c1470_6" & i & "0"), 8, True)
@@ -608,6 +608,11 @@ SkipColumn:
                     ' query's column order, which must match the L2 import's field positions 1 to
                     ' 18.
                     tblNames &= "#L2"
+
+                    If Trim(CStr(.Field("c2000_Kood"))) = "" Then
+                        mErrText = mSAFConnect.Parent.Translate("IdentityCode", SAFLanguageEnum.langUser, SAFLanguageEnum.langDefault) & mSAFConnect.Parent.Translate("Err_MustHaveaValue", SAFLanguageEnum.langUser, SAFLanguageEnum.langDefault) & ": " & Trim(CStr(.Field("c2010_Nimi")))
+                        GoTo LoadErr
+                    End If
 
                     If old_c1010 <> CStr(.Field("c2000_Kood")) Then
                         If old_c1010 <> "" Then EndDOMElement(nlRow, 4) : EndDOMElement(isikNode, 3)
@@ -1353,13 +1358,15 @@ Cont:
         sErr = Err.Description
         On Error Resume Next
         domElem = Nothing : domOB = Nothing
+        If Not FlRs Is Nothing Then FlRs.Close()
         If Not mSAFObj Is Nothing Then mSAFObj.Filter = "" : mSAFObj = Nothing
 
         If TSDMode = "TSDGroup" Then
-            ' Removes the L1 rows without a person link, which includes those imported from the
-            ' folder, so the imported L1 rows stay in the database only for this export. The
-            ' delete runs on success and on failure.
-            mSAFConnect.ExecuteSQL("delete from WPTSDL1_15 where IDWPTSD_15=" & IDWPTSD_15 & " and IDWRPerson is null", SQLExecuteEnum.SQL_UPDATE)
+            ' Removes the L1 and L2 rows without a person link under every selected header, which
+            ' includes those imported from the folder, so the imported rows stay in the database
+            ' only for this export. The deletes run on success and on failure.
+            mSAFConnect.ExecuteSQL("delete from WPTSDL1_15 where IDWPTSD_15 in (select T.ID from WPTSD_15 T where " & sAdditionalFilter & ") and IDWRPerson is null", SQLExecuteEnum.SQL_UPDATE)
+            mSAFConnect.ExecuteSQL("delete from WPTSDL2_15 where IDWPTSD_15 in (select T.ID from WPTSD_15 T where " & sAdditionalFilter & ") and IDWRPerson is null", SQLExecuteEnum.SQL_UPDATE)
         End If
 
         ' Success needs both an empty message and no runtime error.
@@ -1397,12 +1404,13 @@ Cont:
     End Function
 
     ''' <summary>
-    ''' Returns the text unchanged when it is empty or parses as a number in the invariant culture.
-    ''' Anything else becomes NULL. Example: "12.50" stays, while "12,50" becomes NULL.
+    ''' Returns the text unchanged when it parses as a number in the invariant culture, and 0 for
+    ''' empty text. Anything else becomes NULL. Example: "12.50" stays, while "12,50" becomes NULL.
     ''' </summary>
     Private Function SqlNumber(ByVal Value As String) As String
         Dim dValue As Double
-        If Value = "" OrElse Double.TryParse(Value, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, dValue) Then
+        If Value = "" Then Value = "0"
+        If Double.TryParse(Value, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, dValue) Then
             SqlNumber = Value
         Else
             SqlNumber = "NULL"

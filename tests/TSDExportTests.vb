@@ -98,19 +98,27 @@ Public Class TSDExportTests
         Directory.CreateDirectory(GroupFolder)
         File.WriteAllText(Path.Combine(GroupFolder, "branch.tsd"),
             "#L1" & vbTab & "49001010003" & vbTab & "Imported Person" & vbTab & "10" & vbTab & "1000" & vbTab & "1" & vbTab & "EE" & vbTab & "1000" & vbTab & "0" & vbTab & "0" & vbTab & "0" & vbTab & "330" & vbTab & "20" & vbTab & "0" & vbTab & "16" & vbTab & "8" & vbTab & "0" & vbTab & "0" & vbTab & "0" & vbTab & "0" & vbTab & "130.4" & vbCrLf &
-            "#L2" & vbTab & "49001010003" & vbTab & "Imported Person" & vbTab & "FI" & vbTab & "120" & vbTab & "500" & vbTab & "1" & vbTab & "FI" & vbTab & "500" & vbTab & "0" & vbTab & "0" & vbTab & "0" & vbTab & "165" & vbTab & "0" & vbTab & "0" & vbTab & "0" & vbTab & "0" & vbTab & "22" & vbTab & "110" & vbCrLf)
+            "#L2" & vbTab & "49001010003" & vbTab & "Imported Person" & vbTab & "FI" & vbTab & "120" & vbTab & "500" & vbTab & "1" & vbTab & "FI" & vbTab & "500" & vbTab & "" & vbTab & "0" & vbTab & "0" & vbTab & "165" & vbTab & "0" & vbTab & "0" & vbTab & "0" & vbTab & "0" & vbTab & "22" & vbTab & "110" & vbCrLf)
         SetOption("TSDExportType", "TSDGroup")
         SetOption("TSDFolder", GroupFolder)
 
         Dim Doc As XmlDocument = Export()
+        ' Totals: 500 + 130.4 + 110, 990 + 330 + 165, 48 + 16 + 8, 20 + 20.
+        Dim Totals() As String = {"740.40", "12.50", "1485.00", "72.00", "40.00", "2349.90"}
 
         Assert.Equal({Success}, Callback.Messages)
-        ' Totals: 500 + 130.4 + 110, 990 + 330 + 165, 48 + 16 + 8, 20 + 20.
-        Assert.Equal({"740.40", "12.50", "1485.00", "72.00", "40.00", "2349.90"}, Texts(Doc, "/tsd_vorm/*[starts-with(name(), 'c11')]"))
+        Assert.Equal(Totals, Texts(Doc, "/tsd_vorm/*[starts-with(name(), 'c11')]"))
         Assert.Equal({"130.40"}, Texts(Doc, "//tsd_L1_A_Isik[c1000_Kood='49001010003']//c1170_Tm"))
         Assert.Equal({"110.00"}, Texts(Doc, "//tsd_L2_A_Isik[c2000_Kood='49001010003']//c2170_Tm"))
         Assert.True(File.Exists(Path.Combine(GroupFolder, "branch.tsd.old")))
-        Assert.Equal(0L, Connect.InitObject("select count(*) as N from WPTSDL1_15 where IDWRPerson is null", "", "", "", SAFRecordSetType.rstStatic).Field("N"))
+
+        ' A second run, over two headers, imports the file again under each and removes every imported row.
+        AddOctoberHeader("")
+        Callback.Messages.Clear()
+        Doc = Export(New Integer() {1, 2})
+        Assert.Equal({Success}, Callback.Messages)
+        Assert.Equal(Totals, Texts(Doc, "/tsd_vorm/*[starts-with(name(), 'c11')]"))
+        Assert.Equal(0L, Connect.InitObject("select (select count(*) from WPTSDL1_15 where IDWRPerson is null) + (select count(*) from WPTSDL2_15 where IDWRPerson is null) as N", "", "", "", SAFRecordSetType.rstStatic).Field("N"))
 
         SetOption("TSDFolder", Path.Combine(Folder, "missing"))
         Callback.Messages.Clear()
