@@ -71,15 +71,15 @@ Public Class TSDExp
     Private Function ExportData(ByVal SAFObject As ISAFObject, ByVal Selection As Object, ByVal FileName As String) As Object Implements SAFPluginNET.ISAFImportExportNET.ExportData
         Dim sFileFields() As String
         Dim rowNodes, rowLine, mvtLines, isikNode, aIsikList, domElemList, nlRow, domElem As XmlElement
-        Dim domSave As System.IO.StreamWriter
+        Dim fileWriter As System.IO.StreamWriter
         Dim IDWPTSD_15, IDWPTSDL3_15, i As Integer
         Dim bSkipExport As Boolean
-        Dim qStr, tblNames, TSDMode, old_c1010, str, q_c110_tm As String
+        Dim qStr, sPersonList, TSDMode, sPersonCode, sL3Type, sFieldName As String
         Dim iField As ISAFField
         Dim dtDocDate As Date, Fields As ISAFFields
         Dim nlRows As ISAFObject
-        Dim FlRs As IO.StreamReader
-        Dim q_rowType As String = ""
+        Dim fileReader As IO.StreamReader
+        Dim sIDList As String = ""
         Dim sAdditionalFilter As String = ""
 
         ' Any runtime error jumps to LoadErr, and its description is shown along with mErrText.
@@ -99,10 +99,10 @@ Public Class TSDExp
 
         If Not IsNothing(Selection) Then
             If IsArray(Selection) Then
-                ' Builds a list like ",5,7". Mid(q_rowType, 2) then drops the leading comma,
+                ' Builds a list like ",5,7". Mid(sIDList, 2) then drops the leading comma,
                 ' giving "T.ID in (5,7)".
                 For nRowCount = LBound(Selection) To UBound(Selection)
-                    q_rowType &= "," & SqlNumber(CStr(CType(Selection, Array).GetValue(nRowCount)))
+                    sIDList &= "," & SqlNumber(CStr(CType(Selection, Array).GetValue(nRowCount)))
                 Next
                 ' After the loop nRowCount is UBound + 1. For a zero-based array with one element
                 ' it is 1.
@@ -110,7 +110,7 @@ Public Class TSDExp
                     SAFServFunctions.ParamsValue(mProperties, "Refresh") = "RefreshCurrent"
                 End If
 
-                sAdditionalFilter = "T.ID in (" & Mid(q_rowType, 2) & ")"
+                sAdditionalFilter = "T.ID in (" & Mid(sIDList, 2) & ")"
             ElseIf IsNumeric(Selection) Then
                 sAdditionalFilter = "T.ID=" & CStr(Selection)
                 SAFServFunctions.ParamsValue(mProperties, "Refresh") = "RefreshCurrent"
@@ -138,9 +138,9 @@ Public Class TSDExp
                     ' Option Compare Text makes this match ".TSD" as well. The ".old" copies made
                     ' below end in ".old", so later runs do not import them again.
                     If Right(sFileName, 4) = ".tsd" Then
-                        FlRs = New System.IO.StreamReader(sFileName, True)
+                        fileReader = New System.IO.StreamReader(sFileName, True)
 
-                        Dim sFileContents As String = FlRs.ReadToEnd()
+                        Dim sFileContents As String = fileReader.ReadToEnd()
                         ' Rows must be CRLF-separated, because the file is split on vbCrLf.
                         Dim sFileRows() As String = Split(sFileContents, vbCrLf)
                         Dim sFileLine As String, xRowCount As Integer
@@ -191,7 +191,7 @@ Public Class TSDExp
                             End If
                         Next
 
-                        FlRs.Close()
+                        fileReader.Close()
                         ' The ".old" copy of an earlier run is overwritten. The original .tsd file
                         ' stays in place, so a later run imports it again.
                         System.IO.File.Copy(sFileName, sFileName & ".old", True)
@@ -316,14 +316,14 @@ Public Class TSDExp
                 Fields = .Fields
 
                 For Each iField In Fields
-                    q_c110_tm = iField.Name
+                    sFieldName = iField.Name
 
-                    Select Case q_c110_tm
+                    Select Case sFieldName
                         ' ID is internal, and the share has already been written above the list.
                         Case "ID", "c13080_Osatahtsus"
                         Case Else
-                            If Not IsEmptyValue(.Field(q_c110_tm)) Then
-                                Call AddDOMElement(rowNodes, q_c110_tm, .Field(q_c110_tm), 4, iField.FType = SAFDataType.dtCurrency)
+                            If Not IsEmptyValue(.Field(sFieldName)) Then
+                                Call AddDOMElement(rowNodes, sFieldName, .Field(sFieldName), 4, iField.FType = SAFDataType.dtCurrency)
                             End If
                     End Select
                 Next
@@ -338,16 +338,16 @@ Public Class TSDExp
 
         EndDOMElement(domElemList, 1)
 
-        aIsikList = Nothing : isikNode = Nothing : tblNames = "" : mvtLines = Nothing : rowLine = Nothing
+        aIsikList = Nothing : isikNode = Nothing : sPersonList = "" : mvtLines = Nothing : rowLine = Nothing
 
         '
         ' TSD/L1
         '
         StartDOMElement(domElemList, domElem, "tsd_L1_0", 1)
 
-        ' old_c1010 holds the code of the person whose group is currently open. An empty value
+        ' sPersonCode holds the code of the person whose group is currently open. An empty value
         ' means no group has been opened yet.
-        old_c1010 = ""
+        sPersonCode = ""
         ' Linked persons take their code, name and country from the employee and person records.
         ' Imported rows fall back to their own columns. An empty payment code defaults to "10".
         ' Rows are ordered by code, then payment type, for the grouping below.
@@ -381,21 +381,21 @@ Public Class TSDExp
                     ' import reads back. Its tab-separated values follow this query's column
                     ' order, and that order must match the import's field positions 1 to 20. If a
                     ' column is added or reordered here, the import has to change with it.
-                    tblNames &= "#L1"
+                    sPersonList &= "#L1"
 
 
                     ' Rows are ordered by personal code, so a change of code starts a new person.
                     ' The previous person's vmList and Isik elements are closed first. If the
                     ' ORDER BY changes, one person can be split into several Isik elements.
-                    If old_c1010 <> CStr(.Field("c1000_Kood")) Then
-                        If old_c1010 <> "" Then EndDOMElement(nlRow, 4) : EndDOMElement(isikNode, 3)
+                    If sPersonCode <> CStr(.Field("c1000_Kood")) Then
+                        If sPersonCode <> "" Then EndDOMElement(nlRow, 4) : EndDOMElement(isikNode, 3)
                         StartDOMElement(isikNode, aIsikList, "tsd_L1_A_Isik", 3)
                         AddDOMElement(isikNode, "c1000_Kood", .Field("c1000_Kood"), 4)
                         AddDOMElement(isikNode, "c1010_Nimi", .Field("c1010_Nimi"), 4)
 
                         StartDOMElement(nlRow, isikNode, "vmList", 4)
 
-                        old_c1010 = CStr(.Field("c1000_Kood"))
+                        sPersonCode = CStr(.Field("c1000_Kood"))
                     End If
 
                     StartDOMElement(rowNodes, nlRow, "tsd_L1_A_Vm", 5)
@@ -403,16 +403,16 @@ Public Class TSDExp
                     Fields = .Fields
 
                     For Each iField In Fields
-                        q_c110_tm = iField.Name
+                        sFieldName = iField.Name
                         ' Option Compare Text makes these string comparisons case-insensitive.
-                        ' That is why Left(q_c110_tm, 5) <> "C1160" also excludes the lowercase
+                        ' That is why Left(sFieldName, 5) <> "C1160" also excludes the lowercase
                         ' c1160_ columns, which are written as mvtList below instead.
-                        If iField.FType <> 1000 AndAlso Left(q_c110_tm, 2) <> "ID" AndAlso Len(q_c110_tm) > 6 AndAlso q_c110_tm <> "SYS_FLAGS" Then
-                            If q_c110_tm <> "c1000_Kood" AndAlso q_c110_tm <> "c1010_Nimi" AndAlso Left(q_c110_tm, 5) <> "C1160" Then
+                        If iField.FType <> 1000 AndAlso Left(sFieldName, 2) <> "ID" AndAlso Len(sFieldName) > 6 AndAlso sFieldName <> "SYS_FLAGS" Then
+                            If sFieldName <> "c1000_Kood" AndAlso sFieldName <> "c1010_Nimi" AndAlso Left(sFieldName, 5) <> "C1160" Then
                                 ' The rate is written only for payment codes 10 to 13. For other
                                 ' codes the column is skipped, but the jump lands on SkipColumn,
                                 ' so the value still goes into the person list.
-                                If q_c110_tm = "c1040_OtMaar" Then
+                                If sFieldName = "c1040_OtMaar" Then
                                     Select Case CStr(.Field("c1020_ValiKood"))
                                         Case "10", "11", "12", "13"
                                         Case Else
@@ -424,18 +424,18 @@ Public Class TSDExp
                                 ' The leading and trailing commas make InStr match whole codes
                                 ' only. For example, code "1" searches for ",1," and is not found
                                 ' inside ",11,".
-                                If q_c110_tm <> "c1050_RiikKood" OrElse (InStr(1, ",11,12,19,20,22,23,26,27,30,31,34,35,", "," & CStr(.Field("c1020_ValiKood")) & ",") <> 0) Then
-                                    If IsNumeric(.Field(q_c110_tm)) Then
+                                If sFieldName <> "c1050_RiikKood" OrElse (InStr(1, ",11,12,19,20,22,23,26,27,30,31,34,35,", "," & CStr(.Field("c1020_ValiKood")) & ",") <> 0) Then
+                                    If IsNumeric(.Field(sFieldName)) Then
                                         ' Zero amounts are left out, except c1030_Summa and the
                                         ' rate, which are always written. The rate is also forced
                                         ' numeric, so a zero rate is written as "0" rather than as
                                         ' an empty element.
-                                        If CDbl(.Field(q_c110_tm)) <> 0 Or q_c110_tm = "c1040_OtMaar" Or q_c110_tm = "c1030_Summa" Then
-                                            Call AddDOMElement(rowNodes, mXMLFields(q_c110_tm), .Field(q_c110_tm), 6, iField.FType = SAFDataType.dtCurrency Or q_c110_tm = "c1040_OtMaar")
+                                        If CDbl(.Field(sFieldName)) <> 0 Or sFieldName = "c1040_OtMaar" Or sFieldName = "c1030_Summa" Then
+                                            Call AddDOMElement(rowNodes, mXMLFields(sFieldName), .Field(sFieldName), 6, iField.FType = SAFDataType.dtCurrency Or sFieldName = "c1040_OtMaar")
                                         End If
                                     Else
-                                        If CStr(.Field(q_c110_tm)) <> "" Then
-                                            Call AddDOMElement(rowNodes, mXMLFields(q_c110_tm), .Field(q_c110_tm), 6, iField.FType = SAFDataType.dtCurrency Or q_c110_tm = "c1040_OtMaar")
+                                        If CStr(.Field(sFieldName)) <> "" Then
+                                            Call AddDOMElement(rowNodes, mXMLFields(sFieldName), .Field(sFieldName), 6, iField.FType = SAFDataType.dtCurrency Or sFieldName = "c1040_OtMaar")
                                         End If
                                     End If
                                 End If
@@ -444,11 +444,11 @@ Public Class TSDExp
 SkipColumn:
                         ' TSD Persons expects all fields to be exported in one file
                         If TSDMode = "TSDPersons" Then
-                            If iField.FType <> 1000 And Left(q_c110_tm, 2) <> "ID" And Len(q_c110_tm) > 6 And q_c110_tm <> "SYS_FLAGS" Then
+                            If iField.FType <> 1000 And Left(sFieldName, 2) <> "ID" And Len(sFieldName) > 6 And sFieldName <> "SYS_FLAGS" Then
                                 ' Non-text values have commas replaced by dots, so SqlNumber's
                                 ' invariant-culture parse accepts them on import. Example: "12,5"
                                 ' is written as "12.5".
-                                tblNames &= vbTab & If(iField.FType = SAFDataType.dtString, CStr(.Field(q_c110_tm)), Replace(CStr(.Field(q_c110_tm)), ",", "."))
+                                sPersonList &= vbTab & If(iField.FType = SAFDataType.dtString, CStr(.Field(sFieldName)), Replace(CStr(.Field(sFieldName)), ",", "."))
                             End If
                         End If
                     Next
@@ -474,7 +474,7 @@ SkipColumn:
                     EndDOMElement(rowNodes, 5)
 
                     ' Every person-list row ends with CRLF. The import splits files on CRLF only.
-                    tblNames &= vbCrLf
+                    sPersonList &= vbCrLf
                     .NextRec()
                 End While
             End If
@@ -483,14 +483,14 @@ SkipColumn:
         nlRows = Nothing
 
         ' Closes the last person group. This happens only if at least one row opened a group.
-        If old_c1010 <> "" Then
+        If sPersonCode <> "" Then
             EndDOMElement(nlRow, 4) : EndDOMElement(isikNode, 3) : EndDOMElement(aIsikList, 2)
         End If
 
         '
         ' TSD/L1B
         '
-        old_c1010 = ""
+        sPersonCode = ""
         ' Same layout as L1A. Payment codes default to "10", and the c1470 amounts become mvtList
         ' entries.
         nlRows = mSAFConnect.Parent.InitObject("select isnull(E.IdentityCode,L.c1300_Kood) as c1300_Kood, isnull(ltrim(E.FirstName+N' '+E.SurName),c1310_Nimi) as c1310_Nimi" & vbCrLf &
@@ -515,15 +515,15 @@ SkipColumn:
                         GoTo LoadErr
                     End If
 
-                    If old_c1010 <> CStr(.Field("c1300_Kood")) Then
-                        If old_c1010 <> "" Then EndDOMElement(nlRow, 4) : EndDOMElement(isikNode, 3)
+                    If sPersonCode <> CStr(.Field("c1300_Kood")) Then
+                        If sPersonCode <> "" Then EndDOMElement(nlRow, 4) : EndDOMElement(isikNode, 3)
                         StartDOMElement(isikNode, aIsikList, "tsd_L1_B_Isik", 3)
                         AddDOMElement(isikNode, "c1300_Kood", .Field("c1300_Kood"), 4)
                         AddDOMElement(isikNode, "c1310_Nimi", .Field("c1310_Nimi"), 4)
 
                         StartDOMElement(nlRow, isikNode, "vmList", 4)
 
-                        old_c1010 = CStr(.Field("c1300_Kood"))
+                        sPersonCode = CStr(.Field("c1300_Kood"))
                     End If
 
                     StartDOMElement(rowNodes, nlRow, "tsd_L1_B_Vm", 5)
@@ -531,18 +531,18 @@ SkipColumn:
                     Fields = .Fields
 
                     For Each iField In Fields
-                        q_c110_tm = iField.Name
+                        sFieldName = iField.Name
                         ' Element names come straight from column names here, not from mXMLFields.
-                        If iField.FType <> 1000 And Left(q_c110_tm, 2) <> "ID" And Len(q_c110_tm) > 6 And q_c110_tm <> "SYS_FLAGS" And q_c110_tm <> "c1300_Kood" And q_c110_tm <> "c1310_Nimi" And Left(q_c110_tm, 5) <> "c1470" Then
-                            If IsNumeric(.Field(q_c110_tm)) Then
+                        If iField.FType <> 1000 And Left(sFieldName, 2) <> "ID" And Len(sFieldName) > 6 And sFieldName <> "SYS_FLAGS" And sFieldName <> "c1300_Kood" And sFieldName <> "c1310_Nimi" And Left(sFieldName, 5) <> "c1470" Then
+                            If IsNumeric(.Field(sFieldName)) Then
                                 ' c1330_Summa is written even when zero. Other zero numbers are
                                 ' left out.
-                                If CDbl(.Field(q_c110_tm)) <> 0 Or q_c110_tm = "c1330_Summa" Then
-                                    Call AddDOMElement(rowNodes, q_c110_tm, .Field(q_c110_tm), 6, iField.FType = SAFDataType.dtCurrency)
+                                If CDbl(.Field(sFieldName)) <> 0 Or sFieldName = "c1330_Summa" Then
+                                    Call AddDOMElement(rowNodes, sFieldName, .Field(sFieldName), 6, iField.FType = SAFDataType.dtCurrency)
                                 End If
                             Else
-                                If CStr(.Field(q_c110_tm)) <> "" Then
-                                    Call AddDOMElement(rowNodes, q_c110_tm, .Field(q_c110_tm), 6, iField.FType = SAFDataType.dtCurrency)
+                                If CStr(.Field(sFieldName)) <> "" Then
+                                    Call AddDOMElement(rowNodes, sFieldName, .Field(sFieldName), 6, iField.FType = SAFDataType.dtCurrency)
                                 End If
                             End If
                         End If
@@ -573,7 +573,7 @@ SkipColumn:
 
         nlRows = Nothing
 
-        If old_c1010 <> "" Then
+        If sPersonCode <> "" Then
             EndDOMElement(nlRow, 4) : EndDOMElement(isikNode, 3) : EndDOMElement(aIsikList, 2)
         End If
 
@@ -584,7 +584,7 @@ SkipColumn:
         '
         StartDOMElement(domElemList, domElem, "tsd_L2_0", 1)
 
-        old_c1010 = ""
+        sPersonCode = ""
         ' An empty OECD code defaults to "120". Workload and residence country come from the
         ' person record when the row is linked.
         nlRows = mSAFConnect.Parent.InitObject("select isnull(E.IdentityCode,L.c2000) as c2000_Kood, isnull(ltrim(E.FirstName+N' '+E.SurName),L.c2010) as c2010_Nimi" & vbCrLf &
@@ -607,22 +607,22 @@ SkipColumn:
                     ' Each L2 row of the person list starts with "#L2". Its 18 values follow this
                     ' query's column order, which must match the L2 import's field positions 1 to
                     ' 18.
-                    tblNames &= "#L2"
+                    sPersonList &= "#L2"
 
                     If Trim(CStr(.Field("c2000_Kood"))) = "" Then
                         mErrText = mSAFConnect.Parent.Translate("IdentityCode", SAFLanguageEnum.langUser, SAFLanguageEnum.langDefault) & mSAFConnect.Parent.Translate("Err_MustHaveaValue", SAFLanguageEnum.langUser, SAFLanguageEnum.langDefault) & ": " & Trim(CStr(.Field("c2010_Nimi")))
                         GoTo LoadErr
                     End If
 
-                    If old_c1010 <> CStr(.Field("c2000_Kood")) Then
-                        If old_c1010 <> "" Then EndDOMElement(nlRow, 4) : EndDOMElement(isikNode, 3)
+                    If sPersonCode <> CStr(.Field("c2000_Kood")) Then
+                        If sPersonCode <> "" Then EndDOMElement(nlRow, 4) : EndDOMElement(isikNode, 3)
                         StartDOMElement(isikNode, aIsikList, "tsd_L2_A_Isik", 3)
                         AddDOMElement(isikNode, "c2000_Kood", .Field("c2000_Kood"), 4)
                         AddDOMElement(isikNode, "c2010_Nimi", .Field("c2010_Nimi"), 4)
 
                         StartDOMElement(nlRow, isikNode, "vmList", 4)
 
-                        old_c1010 = CStr(.Field("c2000_Kood"))
+                        sPersonCode = CStr(.Field("c2000_Kood"))
                     End If
 
                     StartDOMElement(rowNodes, nlRow, "tsd_L2_A_Vm", 5)
@@ -630,23 +630,23 @@ SkipColumn:
                     Fields = .Fields
 
                     For Each iField In Fields
-                        q_c110_tm = iField.Name
-                        If iField.FType <> 1000 And Left(q_c110_tm, 2) <> "ID" And Len(q_c110_tm) > 6 And q_c110_tm <> "SYS_FLAGS" And q_c110_tm <> "c2000_Kood" And q_c110_tm <> "c2010_Nimi" Then
-                            If Not IsEmptyValue(.Field(q_c110_tm)) Then
-                                Call AddDOMElement(rowNodes, mXMLFields(q_c110_tm), .Field(q_c110_tm), 6, iField.FType = SAFDataType.dtCurrency)
+                        sFieldName = iField.Name
+                        If iField.FType <> 1000 And Left(sFieldName, 2) <> "ID" And Len(sFieldName) > 6 And sFieldName <> "SYS_FLAGS" And sFieldName <> "c2000_Kood" And sFieldName <> "c2010_Nimi" Then
+                            If Not IsEmptyValue(.Field(sFieldName)) Then
+                                Call AddDOMElement(rowNodes, mXMLFields(sFieldName), .Field(sFieldName), 6, iField.FType = SAFDataType.dtCurrency)
                             End If
                         End If
 
                         ' TSD Persons expects all fields to be exported in one file
                         If TSDMode = "TSDPersons" Then
-                            If iField.FType <> 1000 And Left(q_c110_tm, 2) <> "ID" And Len(q_c110_tm) > 6 And q_c110_tm <> "SYS_FLAGS" Then
-                                tblNames &= vbTab & If(iField.FType = SAFDataType.dtString, CStr(.Field(q_c110_tm)), Replace(CStr(.Field(q_c110_tm)), ",", "."))
+                            If iField.FType <> 1000 And Left(sFieldName, 2) <> "ID" And Len(sFieldName) > 6 And sFieldName <> "SYS_FLAGS" Then
+                                sPersonList &= vbTab & If(iField.FType = SAFDataType.dtString, CStr(.Field(sFieldName)), Replace(CStr(.Field(sFieldName)), ",", "."))
                             End If
                         End If
                     Next
 
                     EndDOMElement(rowNodes, 5)
-                    tblNames &= vbCrLf
+                    sPersonList &= vbCrLf
                     .NextRec()
                 End While
             End If
@@ -654,14 +654,14 @@ SkipColumn:
 
         nlRows = Nothing
 
-        If old_c1010 <> "" Then
+        If sPersonCode <> "" Then
             EndDOMElement(nlRow, 4) : EndDOMElement(isikNode, 3) : EndDOMElement(aIsikList, 2)
         End If
 
         '
         ' TSD/L2B
         '
-        old_c1010 = ""
+        sPersonCode = ""
         ' An empty OECD code defaults to "120".
         nlRows = mSAFConnect.Parent.InitObject("select isnull(E.IdentityCode,L.c2300_Kood) as c2300_Kood, isnull(ltrim(E.FirstName+N' '+E.SurName),L.c2310_Nimi) as c2310_Nimi" & vbCrLf &
            "   , case when isnull(O.Code,L.c2320_ValiKood)=N'' then N'120' else isnull(O.Code,L.c2320_ValiKood) end as c2320_ValiKood" & vbCrLf &
@@ -685,15 +685,15 @@ SkipColumn:
                         GoTo LoadErr
                     End If
 
-                    If old_c1010 <> CStr(.Field("c2300_Kood")) Then
-                        If old_c1010 <> "" Then EndDOMElement(nlRow, 4) : EndDOMElement(isikNode, 3)
+                    If sPersonCode <> CStr(.Field("c2300_Kood")) Then
+                        If sPersonCode <> "" Then EndDOMElement(nlRow, 4) : EndDOMElement(isikNode, 3)
                         StartDOMElement(isikNode, aIsikList, "tsd_L2_B_Isik", 3)
                         AddDOMElement(isikNode, "c2300_Kood", .Field("c2300_Kood"), 4)
                         AddDOMElement(isikNode, "c2310_Nimi", .Field("c2310_Nimi"), 4)
 
                         StartDOMElement(nlRow, isikNode, "vmList", 4)
 
-                        old_c1010 = CStr(.Field("c2300_Kood"))
+                        sPersonCode = CStr(.Field("c2300_Kood"))
                     End If
 
                     StartDOMElement(rowNodes, nlRow, "tsd_L2_B_Vm", 5)
@@ -701,16 +701,16 @@ SkipColumn:
                     Fields = .Fields
 
                     For Each iField In Fields
-                        q_c110_tm = iField.Name
-                        If iField.FType <> 1000 And Left(q_c110_tm, 2) <> "ID" And Len(q_c110_tm) > 6 And q_c110_tm <> "SYS_FLAGS" And q_c110_tm <> "c2300_Kood" And q_c110_tm <> "c2310_Nimi" Then
-                            If IsNumeric(.Field(q_c110_tm)) Then
+                        sFieldName = iField.Name
+                        If iField.FType <> 1000 And Left(sFieldName, 2) <> "ID" And Len(sFieldName) > 6 And sFieldName <> "SYS_FLAGS" And sFieldName <> "c2300_Kood" And sFieldName <> "c2310_Nimi" Then
+                            If IsNumeric(.Field(sFieldName)) Then
                                 ' Every zero number is left out here, the sum included.
-                                If CDbl(.Field(q_c110_tm)) <> 0 Then
-                                    Call AddDOMElement(rowNodes, mXMLFields(q_c110_tm), .Field(q_c110_tm), 6, iField.FType = SAFDataType.dtCurrency)
+                                If CDbl(.Field(sFieldName)) <> 0 Then
+                                    Call AddDOMElement(rowNodes, mXMLFields(sFieldName), .Field(sFieldName), 6, iField.FType = SAFDataType.dtCurrency)
                                 End If
                             Else
-                                If CStr(.Field(q_c110_tm)) <> "" Then
-                                    Call AddDOMElement(rowNodes, mXMLFields(q_c110_tm), .Field(q_c110_tm), 6, iField.FType = SAFDataType.dtCurrency)
+                                If CStr(.Field(sFieldName)) <> "" Then
+                                    Call AddDOMElement(rowNodes, mXMLFields(sFieldName), .Field(sFieldName), 6, iField.FType = SAFDataType.dtCurrency)
                                 End If
                             End If
                         End If
@@ -725,7 +725,7 @@ SkipColumn:
 
         nlRows = Nothing
 
-        If old_c1010 <> "" Then
+        If sPersonCode <> "" Then
             EndDOMElement(nlRow, 4) : EndDOMElement(isikNode, 3) : EndDOMElement(aIsikList, 2)
         End If
 
@@ -739,7 +739,7 @@ SkipColumn:
         '
         ' TSD/L3
         '
-        str = ""
+        sL3Type = ""
 
         StartDOMElement(domElemList, domElem, "tsd_L3_0", 1)
 
@@ -752,12 +752,12 @@ SkipColumn:
                 IDWPTSDL3_15 = CInt(.Field("ID"))
                 Fields = .Fields
                 For Each iField In Fields
-                    q_c110_tm = iField.Name
+                    sFieldName = iField.Name
                     ' The five summary fields are left out here and written in their own tsd_L3_6
                     ' block at the end of the section.
-                    If Left(q_c110_tm, 2) <> "ID" And q_c110_tm <> "SYS_FLAGS" And q_c110_tm <> "c3900_Kasum" And q_c110_tm <> "c3910_MvKasum" And q_c110_tm <> "c3920_Kahjum" And q_c110_tm <> "c3930_AvansTmKasum" And q_c110_tm <> "c3940_AvansTm" Then
-                        If Not IsEmptyValue(.Field(q_c110_tm)) Then
-                            Call AddDOMElement(domElemList, mXMLFields(q_c110_tm), .Field(q_c110_tm), 2, iField.FType = SAFDataType.dtCurrency)
+                    If Left(sFieldName, 2) <> "ID" And sFieldName <> "SYS_FLAGS" And sFieldName <> "c3900_Kasum" And sFieldName <> "c3910_MvKasum" And sFieldName <> "c3920_Kahjum" And sFieldName <> "c3930_AvansTmKasum" And sFieldName <> "c3940_AvansTm" Then
+                        If Not IsEmptyValue(.Field(sFieldName)) Then
+                            Call AddDOMElement(domElemList, mXMLFields(sFieldName), .Field(sFieldName), 2, iField.FType = SAFDataType.dtCurrency)
                         End If
                     End If
                 Next
@@ -784,10 +784,10 @@ SkipColumn:
 
                     Fields = .Fields
                     For Each iField In Fields
-                        q_c110_tm = iField.Name
-                        If Left(q_c110_tm, 2) <> "ID" And q_c110_tm <> "SYS_FLAGS" Then
-                            If Not IsEmptyValue(.Field(q_c110_tm)) Then
-                                Call AddDOMElement(rowNodes, mXMLFields(q_c110_tm), .Field(q_c110_tm), 4, iField.FType = SAFDataType.dtCurrency)
+                        sFieldName = iField.Name
+                        If Left(sFieldName, 2) <> "ID" And sFieldName <> "SYS_FLAGS" Then
+                            If Not IsEmptyValue(.Field(sFieldName)) Then
+                                Call AddDOMElement(rowNodes, mXMLFields(sFieldName), .Field(sFieldName), 4, iField.FType = SAFDataType.dtCurrency)
                             End If
                         End If
                     Next
@@ -814,30 +814,30 @@ SkipColumn:
             While Not .EOF
                 ' A change of Type closes the previous type's list and opens a new one. Example:
                 ' Type "B" opens tsd_L3_4_BList, holding tsd_L3_4_B entries.
-                If str <> CStr(.Field("Type")) Then
-                    If str <> "" Then
+                If sL3Type <> CStr(.Field("Type")) Then
+                    If sL3Type <> "" Then
                         EndDOMElement(nlRow, 2)
                     End If
 
-                    str = CStr(.Field("Type"))
+                    sL3Type = CStr(.Field("Type"))
 
-                    StartDOMElement(nlRow, domElemList, "tsd_L3_4_" & str & "List", 2)
+                    StartDOMElement(nlRow, domElemList, "tsd_L3_4_" & sL3Type & "List", 2)
                 End If
 
-                StartDOMElement(rowNodes, nlRow, "tsd_L3_4_" & str, 3)
+                StartDOMElement(rowNodes, nlRow, "tsd_L3_4_" & sL3Type, 3)
 
                 ' Only types A, B and C get content. Any other type produces an empty entry.
-                If str = "A" Then
+                If sL3Type = "A" Then
                     AddDOMElement(rowNodes, "c3401_Kood", .Field("RegNo"), 4)
                     AddDOMElement(rowNodes, "c3402_Nimi", .Field("Name"), 4)
                     AddDOMElement(rowNodes, "c3403_Kpv", .Field("c3x03_Kpv"), 4)
                     AddDOMElement(rowNodes, "c3404_YV", .Field("c3x04"), 4, .Fields("c3x04").FType = SAFDataType.dtCurrency)
-                ElseIf str = "B" Then
+                ElseIf sL3Type = "B" Then
                     AddDOMElement(rowNodes, "c3501_Kood", .Field("RegNo"), 4)
                     AddDOMElement(rowNodes, "c3502_Nimi", .Field("Name"), 4)
                     AddDOMElement(rowNodes, "c3503_Kpv", .Field("c3x03_Kpv"), 4)
                     AddDOMElement(rowNodes, "c3504_YM", .Field("c3x04"), 4, .Fields("c3x04").FType = SAFDataType.dtCurrency)
-                ElseIf str = "C" Then
+                ElseIf sL3Type = "C" Then
                     AddDOMElement(rowNodes, "c3601_Kood", .Field("RegNo"), 4)
                     AddDOMElement(rowNodes, "c3602_Nimi", .Field("Name"), 4)
                     AddDOMElement(rowNodes, "c3603_Kpv", .Field("c3x03_Kpv"), 4)
@@ -852,7 +852,7 @@ SkipColumn:
 
         nlRows = Nothing
 
-        If str <> "" Then
+        If sL3Type <> "" Then
             EndDOMElement(nlRow, 2)
         End If
 
@@ -868,10 +868,10 @@ SkipColumn:
 
                 Fields = .Fields
                 For Each iField In Fields
-                    q_c110_tm = iField.Name
-                    If Left(q_c110_tm, 2) <> "ID" And q_c110_tm <> "SYS_FLAGS" Then
-                        If Not IsEmptyValue(.Field(q_c110_tm)) Then
-                            Call AddDOMElement(nlRow, q_c110_tm, .Field(q_c110_tm), 4, iField.FType = SAFDataType.dtCurrency)
+                    sFieldName = iField.Name
+                    If Left(sFieldName, 2) <> "ID" And sFieldName <> "SYS_FLAGS" Then
+                        If Not IsEmptyValue(.Field(sFieldName)) Then
+                            Call AddDOMElement(nlRow, sFieldName, .Field(sFieldName), 4, iField.FType = SAFDataType.dtCurrency)
                         End If
                     End If
                 Next
@@ -897,10 +897,10 @@ SkipColumn:
             While Not .EOF
                 Fields = .Fields
                 For Each iField In Fields
-                    q_c110_tm = iField.Name
-                    If Left(q_c110_tm, 2) <> "ID" And q_c110_tm <> "SYS_FLAGS" Then
-                        If Not IsEmptyValue(.Field(q_c110_tm)) Then
-                            Call AddDOMElement(domElemList, mXMLFields(q_c110_tm), .Field(q_c110_tm), 2, iField.FType = SAFDataType.dtCurrency)
+                    sFieldName = iField.Name
+                    If Left(sFieldName, 2) <> "ID" And sFieldName <> "SYS_FLAGS" Then
+                        If Not IsEmptyValue(.Field(sFieldName)) Then
+                            Call AddDOMElement(domElemList, mXMLFields(sFieldName), .Field(sFieldName), 2, iField.FType = SAFDataType.dtCurrency)
                         End If
                     End If
                 Next
@@ -924,15 +924,15 @@ SkipColumn:
             While Not .EOF
                 Fields = .Fields
                 For Each iField In Fields
-                    q_c110_tm = iField.Name
-                    If Left(q_c110_tm, 2) <> "ID" And q_c110_tm <> "SYS_FLAGS" Then
-                        If IsEmptyValue(.Field(q_c110_tm)) Then
+                    sFieldName = iField.Name
+                    If Left(sFieldName, 2) <> "ID" And sFieldName <> "SYS_FLAGS" Then
+                        If IsEmptyValue(.Field(sFieldName)) Then
                             ' The two month fields are always written, even when empty or zero.
                             ' All other empty fields are skipped.
-                            If q_c110_tm <> "c5100_KyKuluKuu" AndAlso q_c110_tm <> "c5010_IKiKuu" Then GoTo NextXMLField
+                            If sFieldName <> "c5100_KyKuluKuu" AndAlso sFieldName <> "c5010_IKiKuu" Then GoTo NextXMLField
                         End If
 
-                        Call AddDOMElement(domElemList, mXMLFields(q_c110_tm), .Field(q_c110_tm), 2, iField.FType = SAFDataType.dtCurrency)
+                        Call AddDOMElement(domElemList, mXMLFields(sFieldName), .Field(sFieldName), 2, iField.FType = SAFDataType.dtCurrency)
 NextXMLField:
                     End If
                 Next
@@ -959,10 +959,10 @@ NextXMLField:
                 IDWPTSDL3_15 = CInt(.Field("ID"))
                 Fields = .Fields
                 For Each iField In Fields
-                    q_c110_tm = iField.Name
-                    If Left(q_c110_tm, 2) <> "ID" And q_c110_tm <> "SYS_FLAGS" Then
-                        If Not IsEmptyValue(.Field(q_c110_tm)) Then
-                            Call AddDOMElement(domElemList, mXMLFields(q_c110_tm), .Field(q_c110_tm), 2, iField.FType = SAFDataType.dtCurrency)
+                    sFieldName = iField.Name
+                    If Left(sFieldName, 2) <> "ID" And sFieldName <> "SYS_FLAGS" Then
+                        If Not IsEmptyValue(.Field(sFieldName)) Then
+                            Call AddDOMElement(domElemList, mXMLFields(sFieldName), .Field(sFieldName), 2, iField.FType = SAFDataType.dtCurrency)
                         End If
                     End If
                 Next
@@ -981,10 +981,10 @@ NextXMLField:
 
                     Fields = .Fields
                     For Each iField In Fields
-                        q_c110_tm = iField.Name
-                        If Left(q_c110_tm, 2) <> "ID" And q_c110_tm <> "SYS_FLAGS" Then
-                            If Not IsEmptyValue(.Field(q_c110_tm)) Then
-                                Call AddDOMElement(rowNodes, mXMLFields(q_c110_tm), .Field(q_c110_tm), 4, iField.FType = SAFDataType.dtCurrency)
+                        sFieldName = iField.Name
+                        If Left(sFieldName, 2) <> "ID" And sFieldName <> "SYS_FLAGS" Then
+                            If Not IsEmptyValue(.Field(sFieldName)) Then
+                                Call AddDOMElement(rowNodes, mXMLFields(sFieldName), .Field(sFieldName), 4, iField.FType = SAFDataType.dtCurrency)
                             End If
                         End If
                     Next
@@ -1016,10 +1016,10 @@ NextXMLField:
 
                     Fields = .Fields
                     For Each iField In Fields
-                        q_c110_tm = iField.Name
-                        If Left(q_c110_tm, 2) <> "ID" And q_c110_tm <> "SYS_FLAGS" Then
-                            If Not IsEmptyValue(.Field(q_c110_tm)) Then
-                                Call AddDOMElement(rowNodes, mXMLFields(q_c110_tm), .Field(q_c110_tm), 4, iField.FType = SAFDataType.dtCurrency)
+                        sFieldName = iField.Name
+                        If Left(sFieldName, 2) <> "ID" And sFieldName <> "SYS_FLAGS" Then
+                            If Not IsEmptyValue(.Field(sFieldName)) Then
+                                Call AddDOMElement(rowNodes, mXMLFields(sFieldName), .Field(sFieldName), 4, iField.FType = SAFDataType.dtCurrency)
                             End If
                         End If
                     Next
@@ -1054,11 +1054,11 @@ NextXMLField:
                     IDWPTSDL3_15 = CInt(.Field("ID"))
                     Fields = .Fields
                     For Each iField In Fields
-                        q_c110_tm = iField.Name
+                        sFieldName = iField.Name
                         ' The five summary fields are written later in tsd_L7_5.
-                        If Left(q_c110_tm, 2) <> "ID" And q_c110_tm <> "SYS_FLAGS" And q_c110_tm <> "c7600_Kasum" And q_c110_tm <> "c7610_Tulu" And q_c110_tm <> "c7620_Kahjum" And q_c110_tm <> "c7630_AvansTmKasum" And q_c110_tm <> "c7640_AvansTm" Then
-                            If Not IsEmptyValue(.Field(q_c110_tm)) Then
-                                Call AddDOMElement(domElemList, mXMLFields(q_c110_tm), .Field(q_c110_tm), 2, iField.FType = SAFDataType.dtCurrency)
+                        If Left(sFieldName, 2) <> "ID" And sFieldName <> "SYS_FLAGS" And sFieldName <> "c7600_Kasum" And sFieldName <> "c7610_Tulu" And sFieldName <> "c7620_Kahjum" And sFieldName <> "c7630_AvansTmKasum" And sFieldName <> "c7640_AvansTm" Then
+                            If Not IsEmptyValue(.Field(sFieldName)) Then
+                                Call AddDOMElement(domElemList, mXMLFields(sFieldName), .Field(sFieldName), 2, iField.FType = SAFDataType.dtCurrency)
                             End If
                         End If
                     Next
@@ -1083,10 +1083,10 @@ NextXMLField:
 
                         Fields = .Fields
                         For Each iField In Fields
-                            q_c110_tm = iField.Name
-                            If Left(q_c110_tm, 2) <> "ID" And q_c110_tm <> "SYS_FLAGS" Then
-                                If Not IsEmptyValue(.Field(q_c110_tm)) Then
-                                    Call AddDOMElement(rowNodes, mXMLFields(q_c110_tm), .Field(q_c110_tm), 4, iField.FType = SAFDataType.dtCurrency)
+                            sFieldName = iField.Name
+                            If Left(sFieldName, 2) <> "ID" And sFieldName <> "SYS_FLAGS" Then
+                                If Not IsEmptyValue(.Field(sFieldName)) Then
+                                    Call AddDOMElement(rowNodes, mXMLFields(sFieldName), .Field(sFieldName), 4, iField.FType = SAFDataType.dtCurrency)
                                 End If
                             End If
                         Next
@@ -1123,10 +1123,10 @@ NextXMLField:
 
                         Fields = .Fields
                         For Each iField In Fields
-                            q_c110_tm = iField.Name
-                            If Left(q_c110_tm, 2) <> "ID" And q_c110_tm <> "SYS_FLAGS" Then
-                                If Not IsEmptyValue(.Field(q_c110_tm)) Then
-                                    Call AddDOMElement(rowNodes, mXMLFields(q_c110_tm), .Field(q_c110_tm), 4, iField.FType = SAFDataType.dtCurrency)
+                            sFieldName = iField.Name
+                            If Left(sFieldName, 2) <> "ID" And sFieldName <> "SYS_FLAGS" Then
+                                If Not IsEmptyValue(.Field(sFieldName)) Then
+                                    Call AddDOMElement(rowNodes, mXMLFields(sFieldName), .Field(sFieldName), 4, iField.FType = SAFDataType.dtCurrency)
                                 End If
                             End If
                         Next
@@ -1163,10 +1163,10 @@ NextXMLField:
 
                         Fields = .Fields
                         For Each iField In Fields
-                            q_c110_tm = iField.Name
-                            If Left(q_c110_tm, 2) <> "ID" And q_c110_tm <> "SYS_FLAGS" Then
-                                If Not IsEmptyValue(.Field(q_c110_tm)) Then
-                                    Call AddDOMElement(rowNodes, q_c110_tm, .Field(q_c110_tm), 4, iField.FType = SAFDataType.dtCurrency)
+                            sFieldName = iField.Name
+                            If Left(sFieldName, 2) <> "ID" And sFieldName <> "SYS_FLAGS" Then
+                                If Not IsEmptyValue(.Field(sFieldName)) Then
+                                    Call AddDOMElement(rowNodes, sFieldName, .Field(sFieldName), 4, iField.FType = SAFDataType.dtCurrency)
                                 End If
                             End If
                         Next
@@ -1200,10 +1200,10 @@ NextXMLField:
 
                         Fields = .Fields
                         For Each iField In Fields
-                            q_c110_tm = iField.Name
-                            If Left(q_c110_tm, 2) <> "ID" And q_c110_tm <> "SYS_FLAGS" Then
-                                If Not IsEmptyValue(.Field(q_c110_tm)) Then
-                                    Call AddDOMElement(rowNodes, mXMLFields(q_c110_tm), .Field(q_c110_tm), 4, iField.FType = SAFDataType.dtCurrency)
+                            sFieldName = iField.Name
+                            If Left(sFieldName, 2) <> "ID" And sFieldName <> "SYS_FLAGS" Then
+                                If Not IsEmptyValue(.Field(sFieldName)) Then
+                                    Call AddDOMElement(rowNodes, mXMLFields(sFieldName), .Field(sFieldName), 4, iField.FType = SAFDataType.dtCurrency)
                                 End If
                             End If
                         Next
@@ -1236,10 +1236,10 @@ NextXMLField:
 
                         Fields = .Fields
                         For Each iField In Fields
-                            q_c110_tm = iField.Name
-                            If Left(q_c110_tm, 2) <> "ID" And q_c110_tm <> "SYS_FLAGS" Then
-                                If Not IsEmptyValue(.Field(q_c110_tm)) Then
-                                    Call AddDOMElement(rowNodes, mXMLFields(q_c110_tm), .Field(q_c110_tm), 4, iField.FType = SAFDataType.dtCurrency)
+                            sFieldName = iField.Name
+                            If Left(sFieldName, 2) <> "ID" And sFieldName <> "SYS_FLAGS" Then
+                                If Not IsEmptyValue(.Field(sFieldName)) Then
+                                    Call AddDOMElement(rowNodes, mXMLFields(sFieldName), .Field(sFieldName), 4, iField.FType = SAFDataType.dtCurrency)
                                 End If
                             End If
                         Next
@@ -1267,10 +1267,10 @@ NextXMLField:
 
                     Fields = .Fields
                     For Each iField In Fields
-                        q_c110_tm = iField.Name
-                        If Left(q_c110_tm, 2) <> "ID" And q_c110_tm <> "SYS_FLAGS" Then
-                            If Not IsEmptyValue(.Field(q_c110_tm)) Then
-                                Call AddDOMElement(rowNodes, q_c110_tm, .Field(q_c110_tm), 4, iField.FType = SAFDataType.dtCurrency)
+                        sFieldName = iField.Name
+                        If Left(sFieldName, 2) <> "ID" And sFieldName <> "SYS_FLAGS" Then
+                            If Not IsEmptyValue(.Field(sFieldName)) Then
+                                Call AddDOMElement(rowNodes, sFieldName, .Field(sFieldName), 4, iField.FType = SAFDataType.dtCurrency)
                             End If
                         End If
                     Next
@@ -1339,9 +1339,9 @@ Kust:
                 End If
             End If
 
-            domSave = New IO.StreamWriter(sFileName)
-            domSave.WriteLine(tblNames)
-            domSave.Close()
+            fileWriter = New IO.StreamWriter(sFileName)
+            fileWriter.WriteLine(sPersonList)
+            fileWriter.Close()
             mErrText = ""
 
         End If
@@ -1358,7 +1358,7 @@ Cont:
         sErr = Err.Description
         On Error Resume Next
         domElem = Nothing : domOB = Nothing
-        If Not FlRs Is Nothing Then FlRs.Close()
+        If Not fileReader Is Nothing Then fileReader.Close()
         If Not mSAFObj Is Nothing Then mSAFObj.Filter = "" : mSAFObj = Nothing
 
         If TSDMode = "TSDGroup" Then
