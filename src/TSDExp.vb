@@ -41,17 +41,17 @@ Public Class TSDExp
     ''' <summary>
     ''' Sets the default file mask and builds the column-to-element map once per instance.
     ''' </summary>
-    Private Sub Class_Initialize_Renamed()
+    Private Sub Class_Initialize()
         mProperties = VB6Helper.VB6Helper.CreateParams()
         SAFServFunctions.ParamsValue(mProperties, "FileMask") = UIStrings.SStr(UIStrings.safStrings.fileFileMask, "", "")
         InitializeXMLFieldCollection()
     End Sub
 	Public Sub New()
 		MyBase.New()
-		Class_Initialize_Renamed()
+		Class_Initialize()
 	End Sub
 
-	Private Sub Class_Terminate_Renamed()
+	Private Sub Class_Terminate()
 		mProperties = Nothing
 	End Sub
 
@@ -74,7 +74,7 @@ Public Class TSDExp
         Dim fileWriter As System.IO.StreamWriter
         Dim IDWPTSD_15, IDWPTSDL3_15, i As Integer
         Dim bSkipExport As Boolean
-        Dim qStr, sPersonList, TSDMode, sPersonCode, sL3Type, sFieldName As String
+        Dim sPersonList, TSDMode, sPersonCode, sL3Type, sFieldName As String
         Dim iField As ISAFField
         Dim dtDocDate As Date, Fields As ISAFFields
         Dim nlRows As ISAFObject
@@ -198,8 +198,6 @@ Public Class TSDExp
                     End If
                 Next
             End If
-
-            qStr = ""
         End If
 
 
@@ -208,9 +206,7 @@ Public Class TSDExp
         ' text nodes added by the DOM helpers are the only layout in the saved file.
         domOB.PreserveWhitespace = True
         ' The declaration must be the first child, so it is appended before the root element.
-        Dim xmlpi As System.Xml.XmlNode = domOB.CreateProcessingInstruction("xml", "version='1.0' encoding='UTF-8'")
-        domOB.AppendChild(xmlpi)
-        xmlpi = Nothing
+        domOB.AppendChild(domOB.CreateProcessingInstruction("xml", "version='1.0' encoding='UTF-8'"))
 
         '
         ' TSD/VORM
@@ -734,7 +730,7 @@ SkipColumn:
         ' In TSDPersons mode annexes L3 to L7 are skipped. The jump also passes over the save and
         ' the schema check, so only the tab-separated person list is written and no XML file is
         ' produced.
-        If TSDMode = "TSDPersons" Then GoTo Kust
+        If TSDMode = "TSDPersons" Then GoTo WritePersonList
 
         '
         ' TSD/L3
@@ -1321,7 +1317,7 @@ NextXMLField:
             mErrText = UIStrings.SStr(UIStrings.safStrings.str_ErrXML) & "!" & vbCrLf & vbCrLf & xmlValidationErrors
         End If
 
-Kust:
+WritePersonList:
         '
         '  TSD listi teise faili lisamine
         '
@@ -1448,7 +1444,7 @@ Cont:
         ' An error inside this routine drops only the element being added and returns. A missing
         ' mXMLFields key is raised in the caller while the arguments are evaluated, before this
         ' routine runs, so it still ends the export.
-        On Error GoTo Kust
+        On Error GoTo SkipElement
 
         ' The type test uses TypeName, so Integer and Long zeros are not blanked here. Only the
         ' three listed types, and the FineRatePerDay element, get zero and decimal handling.
@@ -1489,7 +1485,7 @@ Cont:
         ParentNode.AppendChild(domElem)
         domElem = Nothing
 
-Kust:
+SkipElement:
         Exit Sub
         Resume
     End Sub
@@ -1516,7 +1512,7 @@ Kust:
     ''' Returns True when reading the field raises no error, and False otherwise.
     ''' </summary>
     Private Function FieldExists(ByRef SAFObj As ISAFObject, ByVal FieldName As String) As Boolean
-        On Error GoTo Kust
+        On Error GoTo NoField
 
         Dim v As Object
 
@@ -1526,7 +1522,7 @@ Kust:
 
         Exit Function
 
-Kust:
+NoField:
     End Function
     ''' <summary>
     ''' Maps recordset column names to XML element names. Lookups ignore case. Every column that
